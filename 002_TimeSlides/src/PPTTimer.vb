@@ -7,7 +7,7 @@ Public Class PPTTimer
     Function TimeSlides(ByVal Filename As String) As String
 
         frm = New Form1
-
+        working = True
         frm.StartRehersal(Filename)
         ' Pumps messages every half second until the SlideShowEnded handler clears working.
         While working
