@@ -8,14 +8,14 @@ Public Class Form2
             mname = Environment.GetCommandLineArgs(1)
         Catch ex As Exception
 
-            Clipboard.SetText("Error: " & ex.Message, TextDataFormat.Text)
+            Clipboard.SetDataObject("Error: " & ex.Message, True)
             Me.Close()
             Exit Sub
         End Try
         Dim mtimer As New PPTTimer
         Dim ret As String = mtimer.TimeSlides(mname)
 
-        Clipboard.SetText(ret, TextDataFormat.Text)
+        Clipboard.SetDataObject(ret, True)
         Me.Close()
     End Sub
 End Class
