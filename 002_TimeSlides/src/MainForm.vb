@@ -151,10 +151,7 @@ Public Class MainForm
     End Sub
 
     Private Sub writefile()
-        Dim folder As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
-        ' CodeBase is a file URI, so the six-character scheme prefix is cut to leave a plain
-        ' folder path.
-        If folder.ToLower.StartsWith("file:") Then folder = folder.Remove(0, 6)
+        Dim folder As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
 
         Dim s As New StringBuilder
 
