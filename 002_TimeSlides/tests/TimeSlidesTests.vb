@@ -45,4 +45,21 @@ Public Class TimeSlidesTests
     Public Sub AFileThatCannotBeOpenedIsReported()
         Assert.Equal("File not found or access denied", New PPTTimer().TimeSlides(Path.Combine(Path.GetTempPath(), "missing.pptx")))
     End Sub
+
+    <Fact>
+    Public Sub MainFormListsAndWritesSlidesOneToThree()
+        Dim name As String = Deck(4)
+        Dim slidesFile As String = Path.Combine(Path.GetDirectoryName(GetType(MainForm).Assembly.Location), "slides.txt")
+        File.Delete(slidesFile)
+        Using form As New MainForm, clock As Timer = Presenter(name)
+            form.Show()
+            form.StartRehersal(name)
+            Dim listed As String() = CType(form.Controls("ListBox1"), ListBox).Items.Cast(Of String)().ToArray()
+            Assert.Collection(listed,
+                Sub(entry) Assert.Matches("^1 - [\d.]+$", entry),
+                Sub(entry) Assert.Matches("^2 - [\d.]+$", entry),
+                Sub(entry) Assert.Matches("^3 - \d+$", entry))
+            Assert.Equal(listed, File.ReadAllLines(slidesFile))
+        End Using
+    End Sub
 End Class
