@@ -52,7 +52,6 @@ namespace ANSI2UTF8_02
     BytesRead = Input.GetNext(ref Buffer);
     for (int i = 0; i < BytesRead; i++)
     {
-     if (Buffer[i] == 0x34) Console.WriteLine();
      ISO88591(Buffer[i]);
     }
    }
