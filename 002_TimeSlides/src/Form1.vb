@@ -83,6 +83,8 @@ Public Class Form1
         Dim mcurTime As DateTime = System.DateTime.Now
         ts = mcurTime.Subtract(SlideStartTime)
         Dim CSec As Integer = CInt(ts.TotalSeconds)
+        ' The last slide shown gets its time here, in whole seconds, up to the presentation's close.
+        SLidesResults = SLidesResults & counter.ToString & "- " & Convert.ToString(CSec) & "; "
 
         ' Callers read SlideTimers after SlideShowEnded.
         SlideTimers = SLidesResults
@@ -144,6 +146,7 @@ Public Class Form1
         ' The view already shows the new slide, so subtracting one names the slide just left;
         ' moving to slide 4 after 12.5 seconds on slide 3 appends "3- 12.5; ".
         mCu = ppPresentation.SlideShowWindow.View.Slide.SlideIndex - 1
+        counter = mCu + 1
 
         SLidesResults = SLidesResults & mCu.ToString & "- " & Convert.ToString(CSec) & "; "
 

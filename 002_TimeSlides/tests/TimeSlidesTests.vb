@@ -34,10 +34,10 @@ Public Class TimeSlidesTests
     End Function
 
     <Fact>
-    Public Sub TimesEachSlideLeftUntilThePresentationCloses()
+    Public Sub TimesEachSlideUntilThePresentationCloses()
         Dim name As String = Deck(3)
         Using Presenter(name)
-            Assert.Matches("^0- [\d.]+; 1- [\d.]+; 2- [\d.]+; $", New PPTTimer().TimeSlides(name))
+            Assert.Matches("^0- [\d.]+; 1- [\d.]+; 2- [\d.]+; 3- \d+; $", New PPTTimer().TimeSlides(name))
         End Using
     End Sub
 
