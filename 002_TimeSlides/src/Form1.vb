@@ -120,7 +120,6 @@ Public Class Form1
 
 
         GC.Collect()
-        RaiseEvent SlideShowEnded()
     End Sub
 
     Private Sub writefile()
