@@ -1,4 +1,4 @@
-' Starts MainForm, the TimeSlides window that rehearses slides 1 to 3 of a presentation by hand.
+' Starts MainForm, the TimeSlides window that rehearses every slide of a presentation by hand.
 Module Program
     <STAThread>
     Sub Main()

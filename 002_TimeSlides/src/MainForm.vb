@@ -36,8 +36,7 @@ Public Class MainForm
         'Start new rehearsal of slides.
         oSettings = ppPresentation.SlideShowSettings
         oSettings.StartingSlide = 1
-        ' Only slides 1 to 3 are rehearsed.
-        oSettings.EndingSlide = 3
+        oSettings.EndingSlide = ppPresentation.Slides.Count
         oSettings.AdvanceMode = PowerPoint.PpSlideShowAdvanceMode.ppSlideShowRehearseNewTimings
         oSettings.Run()
 
@@ -82,6 +81,7 @@ Public Class MainForm
         'Do any show initialization here.
         'Initialize counters.
         counter = 0
+        ReDim slides(0)
         SlideStartTime = Now
     End Sub
 

@@ -47,19 +47,23 @@ Public Class TimeSlidesTests
     End Sub
 
     <Fact>
-    Public Sub MainFormListsAndWritesSlidesOneToThree()
+    Public Sub MainFormListsAndWritesEverySlideOfEachRehearsal()
         Dim name As String = Deck(4)
         Dim slidesFile As String = Path.Combine(Path.GetDirectoryName(GetType(MainForm).Assembly.Location), "slides.txt")
         File.Delete(slidesFile)
         Using form As New MainForm, clock As Timer = Presenter(name)
             form.Show()
-            form.StartRehersal(name)
-            Dim listed As String() = CType(form.Controls("ListBox1"), ListBox).Items.Cast(Of String)().ToArray()
-            Assert.Collection(listed,
-                Sub(entry) Assert.Matches("^1 - [\d.]+$", entry),
-                Sub(entry) Assert.Matches("^2 - [\d.]+$", entry),
-                Sub(entry) Assert.Matches("^3 - \d+$", entry))
-            Assert.Equal(listed, File.ReadAllLines(slidesFile))
+            ' A second rehearsal in the same window lists its own slides only.
+            For run As Integer = 1 To 2
+                form.StartRehersal(name)
+                Dim listed As String() = CType(form.Controls("ListBox1"), ListBox).Items.Cast(Of String)().ToArray()
+                Assert.Collection(listed,
+                    Sub(entry) Assert.Matches("^1 - [\d.]+$", entry),
+                    Sub(entry) Assert.Matches("^2 - [\d.]+$", entry),
+                    Sub(entry) Assert.Matches("^3 - [\d.]+$", entry),
+                    Sub(entry) Assert.Matches("^4 - \d+$", entry))
+                Assert.Equal(listed, File.ReadAllLines(slidesFile))
+            Next
         End Using
     End Sub
 End Class
