@@ -45,9 +45,10 @@ Public Class MainForm
         Dim wins As PowerPoint.SlideShowWindows = ppApplication.SlideShowWindows
 
         On Error Resume Next
-        ' Keeps pumping messages so PowerPoint's slide show events reach the handlers; errors here
-        ' are ignored and polling continues.
+        ' Keeps pumping messages so PowerPoint's slide show events reach the handlers; an error ends
+        ' the polling, as once ShowEnds has quit PowerPoint the window count can't be read.
         While (wins.Count >= 1)
+            If Err.Number <> 0 Then Exit While
             System.Windows.Forms.Application.DoEvents()
         End While
 
