@@ -10,8 +10,8 @@ namespace ANSI2UTF8_02
 
   private byte backslash = 0x5c;
   private byte singlequote = 0x27;
-  private byte LeftIcepick = 0x7b;
-  private byte RightIcepick = 0x7d;
+  private byte LeftBrace = 0x7b;
+  private byte RightBrace = 0x7d;
   private byte CarriageReturn = 0x0d;
   private byte LineFeed = 0x0a;
 
@@ -74,7 +74,7 @@ namespace ANSI2UTF8_02
     Output.Write(Hex[Bite & 0xf]);
    }
    else
-   if (Bite == backslash | Bite == LeftIcepick | Bite == RightIcepick)
+   if (Bite == backslash | Bite == LeftBrace | Bite == RightBrace)
    {
     Output.Write(backslash);
     Output.Write(Bite);
@@ -97,7 +97,7 @@ namespace ANSI2UTF8_02
 
   public void UTF8(byte Bite)
   {
-   if (Bite == backslash | Bite == LeftIcepick | Bite == RightIcepick)
+   if (Bite == backslash | Bite == LeftBrace | Bite == RightBrace)
    {
     Output.Write(backslash);
     Output.Write(Bite);
