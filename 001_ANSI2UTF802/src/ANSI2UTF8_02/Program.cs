@@ -6,7 +6,7 @@ namespace ANSI2UTF8_02
  {
   static void Main(string[] args)
   {
-   // With no arguments the output name is derived from the input, e.g. notes.txt gives
+   // With one argument the output name is derived from the input, e.g. notes.txt gives
    // notes.txt.rtf.
    if (args.Length < 1)
    {
@@ -17,12 +17,12 @@ namespace ANSI2UTF8_02
    switch (args.Length)
    {
     case 1:
-     ANSI2UTF8 A = new ANSI2UTF8(args[0], args[0] + ".rtf");
+     new ANSI2UTF8(args[0], args[0] + ".rtf");
      Console.WriteLine("{0} successfully created", args[0] + ".rtf");
      break;
 
     case 2:
-     ANSI2UTF8 B = new ANSI2UTF8(args[0], args[1]);
+     new ANSI2UTF8(args[0], args[1]);
      Console.WriteLine("{0} successfully created", args[1]);
      break;
 
