@@ -13,7 +13,7 @@ Public Class Form1
     Private WithEvents ppApplication As PowerPoint.Application
     Private WithEvents ppPresentation As PowerPoint.Presentation
     Private RunningHidden As Boolean = False
-    Public SLidesResults As String = ""
+    Public SlidesResults As String = ""
     Public SlideTimers As String
     Private oSettings As Microsoft.Office.Interop.PowerPoint.SlideShowSettings
     Public Event SlideShowEnded()
@@ -79,15 +79,13 @@ Public Class Form1
     End Sub
 
     Private Sub ShowEnds() Handles ppApplication.PresentationClose
-        Dim ts As TimeSpan
-        Dim mcurTime As DateTime = System.DateTime.Now
-        ts = mcurTime.Subtract(SlideStartTime)
+        Dim ts As TimeSpan = DateTime.Now.Subtract(SlideStartTime)
         Dim CSec As Integer = CInt(ts.TotalSeconds)
         ' The last slide shown gets its time here, in whole seconds, up to the presentation's close.
-        SLidesResults = SLidesResults & counter.ToString & "- " & Convert.ToString(CSec) & "; "
+        SlidesResults = SlidesResults & counter.ToString & "- " & Convert.ToString(CSec) & "; "
 
         ' Callers read SlideTimers after SlideShowEnded.
-        SlideTimers = SLidesResults
+        SlideTimers = SlidesResults
         Try
             ppPresentation.Save()
         Catch ex As Exception
@@ -131,23 +129,21 @@ Public Class Form1
 
         End If
 
-        SlideTimers = SLidesResults
+        SlideTimers = SlidesResults
 
 
     End Sub
 
     Private Sub NextSlide() Handles ppApplication.SlideShowNextSlide
-        Dim mCu As Integer
-        Dim ts As TimeSpan
-        Dim mcurTime As DateTime = System.DateTime.Now
-        ts = mcurTime.Subtract(SlideStartTime)
+        Dim previousSlide As Integer
+        Dim ts As TimeSpan = DateTime.Now.Subtract(SlideStartTime)
         Dim CSec As Decimal = CDec(ts.TotalSeconds)
         ' The view already shows the new slide, so subtracting one names the slide just left;
         ' moving to slide 4 after 12.5 seconds on slide 3 appends "3- 12.5; ".
-        mCu = ppPresentation.SlideShowWindow.View.Slide.SlideIndex - 1
-        counter = mCu + 1
+        previousSlide = ppPresentation.SlideShowWindow.View.Slide.SlideIndex - 1
+        counter = previousSlide + 1
 
-        SLidesResults = SLidesResults & mCu.ToString & "- " & Convert.ToString(CSec) & "; "
+        SlidesResults = SlidesResults & previousSlide.ToString & "- " & Convert.ToString(CSec) & "; "
 
         ' Restart the clock so each entry covers one slide only.
         SlideStartTime = Now
